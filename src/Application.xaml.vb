@@ -57,6 +57,9 @@ Partial Public Class Application
     End Sub
 
     Private Sub Application_DispatcherUnhandledException(sender As Object, e As DispatcherUnhandledExceptionEventArgs) Handles Me.DispatcherUnhandledException
+        MessageBox.Show(e.Exception.Message, Info.Title, MessageBoxButton.OK, MessageBoxImage.Error)
+        ' Marked handled so the program goes on after the error is shown, as startup goes on after a failure.
+        e.Handled = True
     End Sub
 
 
