@@ -78,8 +78,7 @@ Partial Public Class Application
     Friend ReadOnly Property Info As Microsoft.VisualBasic.ApplicationServices.AssemblyInfo
         Get
             ' A new AssemblyInfo is built on every read.
-            Dim ai As New Microsoft.VisualBasic.ApplicationServices.AssemblyInfo(Reflection.Assembly.GetExecutingAssembly)
-            Return ai
+            Return New Microsoft.VisualBasic.ApplicationServices.AssemblyInfo(Reflection.Assembly.GetExecutingAssembly)
         End Get
     End Property
 
