@@ -70,7 +70,7 @@ Partial Public Class Application
         Try
             ' A wheel-up notch has positive Delta, so subtracting scrolls up. One 120-unit notch
             ' with 3 system scroll lines moves 120*10*3/120 = 30 units.
-            sender.ScrollToVerticalOffset(sender.VerticalOffset - (e.Delta * 10 * Forms.SystemInformation.MouseWheelScrollLines / 120))
+            sender.ScrollToVerticalOffset(sender.VerticalOffset - (e.Delta * 10 * Forms.SystemInformation.MouseWheelScrollLines / Mouse.MouseWheelDeltaForOneLine))
         Catch
         End Try
     End Sub
